@@ -1,0 +1,16 @@
+''' <summary>
+''' The designer settings install the service under LocalService with delayed automatic start.
+''' </summary>
+Public Class ProjectInstaller
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Component Designer.
+        InitializeComponent()
+
+        'Add initialization code after the call to InitializeComponent
+
+    End Sub
+
+End Class
