@@ -61,7 +61,7 @@ Module SyncherInc
         For i = 1 To Len(elstring)
             char1 = Mid(elstring, i, 1)
             If (InStr(char2, char1) = 0) Then
-                ret = ret & "%" & Hex(Asc(char1))
+                ret = ret & "%" & Hex(Asc(char1)).PadLeft(2, "0"c)
             Else
                 ret = ret & char1
             End If

@@ -25,6 +25,7 @@ Public Class FormatoTests
         Assert.False(EsEmailValido("ventas@empresa.v"))
         Assert.Equal("a%26b%25c d", parseString("a&b%c d"))
         Assert.Equal("a%20b.c-d%2F", parseStringSync("a b.c-d/"))
+        Assert.Equal("a%0Ab%09c", parseStringSync("a" & vbLf & "b" & vbTab & "c"))
     End Sub
 
     <Fact>
