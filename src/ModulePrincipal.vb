@@ -228,12 +228,12 @@ Module ModulePrincipal
 	End Function
 
 	''' <summary>
-	''' Stored codes 0 to 4 map to the names below. A missing product, or any other code, gives
-	''' "document".
+	''' Stored codes 0 to 4 map to the names below. A missing product, a NULL code or any other
+	''' code gives "document".
 	''' </summary>
 	Public Function Buscar_Size_Reference(ByVal CodProd As String) As String
 		Dim dtSize_Reference As New DataTable
-		Dim strQuery As String = "SELECT IsNull(gd_size_reference,'document') As gd_size_reference FROM SAPROD_11 WHERE CodProd='" & Replace(CodProd, "'", "''") & "' "
+		Dim strQuery As String = "SELECT IsNull(gd_size_reference,0) As gd_size_reference FROM SAPROD_11 WHERE CodProd='" & Replace(CodProd, "'", "''") & "' "
 		dtSize_Reference = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
 
 		If dtSize_Reference.Rows.Count > 0 Then

@@ -67,8 +67,8 @@ Public Class BaseDatosTests
     <Fact>
     Public Sub DatosDeProducto_TamanoFechaPublicacionExistencia()
         Conectar(PuertoConDatos)
-        Assert.Equal({"document", "normal", "medium", "big", "pallet", "document", "document"},
-                     {"P0", "P1", "P2", "P3", "P4", "P9", "NOEXISTE"}.Select(AddressOf Buscar_Size_Reference))
+        Assert.Equal({"document", "normal", "medium", "big", "pallet", "document", "document", "document"},
+                     {"P0", "P1", "P2", "P3", "P4", "P9", "PN", "NOEXISTE"}.Select(AddressOf Buscar_Size_Reference))
         Assert.Equal("2023-07-01", Buscar_Fecha_Activacion("P1"))
         Assert.Equal("2030-12-31", Buscar_Fecha_Activacion("P2"))
         Assert.Equal("2030-12-31", Buscar_Fecha_Activacion("P0"))

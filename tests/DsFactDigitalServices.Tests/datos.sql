@@ -8,6 +8,7 @@ INSERT INTO SAPROD_11 (CodProd, gd_size_reference) VALUES ('P0', 0);
 INSERT INTO SAPROD_11 (CodProd, gd_size_reference) VALUES ('P3', 3);
 INSERT INTO SAPROD_11 (CodProd, gd_size_reference) VALUES ('P4', 4);
 INSERT INTO SAPROD_11 (CodProd, gd_size_reference) VALUES ('P9', 9);
+INSERT INTO SAPROD_11 (CodProd) VALUES ('PN');
 INSERT INTO SAPROD_11 (CodProd, gd_size_reference, VisibleWeb, Publicar, Descripcion) VALUES ('O''NEIL', 4, 1, 1, 'Bota O''Neil');
 
 INSERT INTO SAEXIS (CodProd, CodUbic, Existen) VALUES ('P1', '01', 5.5);
