@@ -113,6 +113,7 @@ Module ModulePrincipal
 
             Catch ex As Exception
                 objReader.Close()
+                RegistrarLog(Now & " Error al leer configuracion.ini: " & ex.Message)
             End Try
 
             ' Built even after a read failure, from whatever fields were assigned. BDPortTelreLia
