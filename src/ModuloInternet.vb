@@ -67,25 +67,27 @@ Module ModuloInternet
         dataStream.Close()
         ' Get the response.
         Dim response As WebResponse = request.GetResponse()
-        ' Display the status.
-        Console.WriteLine(CType(response, HttpWebResponse).StatusDescription)
-        ' Get the stream containing content returned by the server.
-        dataStream = response.GetResponseStream()
-        ' Open the stream using a StreamReader for easy access.
-        Dim reader As New StreamReader(dataStream)
-        ' Read the content.
+        Try
+            ' Display the status.
+            Console.WriteLine(CType(response, HttpWebResponse).StatusDescription)
+            ' Get the stream containing content returned by the server.
+            dataStream = response.GetResponseStream()
+            ' Open the stream using a StreamReader for easy access.
+            Dim reader As New StreamReader(dataStream)
+            ' Read the content.
 
-        Dim responseFromServer As String = reader.ReadToEnd()
-        ' Display the content.
-        Console.WriteLine(responseFromServer)
-        ' Holds the last response body, overwritten on every call.
-        MensajeError = responseFromServer
-        ' Clean up the streams.
-        reader.Close()
-        dataStream.Close()
-        response.Close()
-
-        Return responseFromServer
+            Dim responseFromServer As String = reader.ReadToEnd()
+            ' Display the content.
+            Console.WriteLine(responseFromServer)
+            ' Holds the last response body, overwritten on every call.
+            MensajeError = responseFromServer
+            ' Clean up the streams.
+            reader.Close()
+            dataStream.Close()
+            Return responseFromServer
+        Finally
+            response.Close()
+        End Try
 
     End Function
 
