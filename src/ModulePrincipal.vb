@@ -94,7 +94,6 @@ Module ModulePrincipal
 
     'Funciones y Procedimientos globales 
     Public Sub LeerArchivoConfiguracionBD()
-        Dim wrapper As New Simple3Des("CLAVE_3DES_PLACEHOLDER")
         Dim strRuta As String = "C:\Saint\DsFactDigital\configuracion.ini"
 
         If Not File.Exists(strRuta) Then
