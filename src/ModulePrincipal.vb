@@ -320,11 +320,11 @@ Module ModulePrincipal
 	''' Returns "" when there is no configuration row.
 	''' </summary>
 	Public Function BuscarTokenKey() As String
-		Dim dtFactor As New DataTable
+		Dim dtTokenKey As New DataTable
 		Dim strQuery As String = "SELECT consumer_key FROM Ds_WooCommerce_Conf "
-		dtFactor = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
-		If dtFactor.Rows.Count > 0 Then
-            Return dtFactor.Rows(0).Item("consumer_key")
+		dtTokenKey = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
+		If dtTokenKey.Rows.Count > 0 Then
+            Return dtTokenKey.Rows(0).Item("consumer_key")
         Else
             Return ""
         End If
@@ -333,11 +333,11 @@ Module ModulePrincipal
 	''' Returns "" when there is no configuration row.
 	''' </summary>
 	Public Function BuscarTokenSecret() As String
-		Dim dtFactor As New DataTable
+		Dim dtTokenSecret As New DataTable
 		Dim strQuery As String = "SELECT consumer_secret FROM Ds_WooCommerce_Conf "
-		dtFactor = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
-		If dtFactor.Rows.Count > 0 Then
-            Return dtFactor.Rows(0).Item("consumer_secret")
+		dtTokenSecret = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
+		If dtTokenSecret.Rows.Count > 0 Then
+            Return dtTokenSecret.Rows(0).Item("consumer_secret")
         Else
             Return ""
         End If
@@ -346,11 +346,11 @@ Module ModulePrincipal
 	''' Returns False when the product has no SAPROD_11 row.
 	''' </summary>
 	Public Function buscarPublicar(ByVal CodProd As String) As Boolean
-		Dim dtFactor As New DataTable
+		Dim dtPublicar As New DataTable
 		Dim strQuery As String = "SELECT Publicar FROM SAPROD_11 WHERE CodProd ='" & Replace(CodProd, "'", "''") & "' "
-		dtFactor = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
-		If dtFactor.Rows.Count > 0 Then
-            Return dtFactor.Rows(0).Item("Publicar")
+		dtPublicar = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
+		If dtPublicar.Rows.Count > 0 Then
+            Return dtPublicar.Rows(0).Item("Publicar")
         Else
             Return False
         End If
@@ -500,11 +500,11 @@ Module ModulePrincipal
     ''' Truncated to 35 characters. A shorter banner is returned whole.
     ''' </summary>
     Public Function buscarBannerFac() As String
-		Dim dtDescrip As New DataTable
+		Dim dtBanner As New DataTable
 		Dim strQuery As String = "SELECT bannerFac FROM Ds_FactDigital_Conf "
-        dtDescrip = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
-        If dtDescrip.Rows.Count > 0 Then
-            Return Mid(dtDescrip.Rows(0).Item("bannerFac"), 1, 35)
+        dtBanner = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
+        If dtBanner.Rows.Count > 0 Then
+            Return Mid(dtBanner.Rows(0).Item("bannerFac"), 1, 35)
         Else
             Return ""
         End If
@@ -514,11 +514,11 @@ Module ModulePrincipal
 	''' Same 35-character limit as the invoice banner.
 	''' </summary>
 	Public Function buscarBannerNC() As String
-		Dim dtDescrip As New DataTable
+		Dim dtBanner As New DataTable
 		Dim strQuery As String = "SELECT bannerNC FROM Ds_FactDigital_Conf "
-		dtDescrip = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
-		If dtDescrip.Rows.Count > 0 Then
-			Return Mid(dtDescrip.Rows(0).Item("bannerNC"), 1, 35)
+		dtBanner = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
+		If dtBanner.Rows.Count > 0 Then
+			Return Mid(dtBanner.Rows(0).Item("bannerNC"), 1, 35)
 		Else
 			Return ""
 		End If
@@ -528,11 +528,11 @@ Module ModulePrincipal
 	''' Same 35-character limit as the invoice banner.
 	''' </summary>
 	Public Function buscarBannerND() As String
-		Dim dtDescrip As New DataTable
+		Dim dtBanner As New DataTable
 		Dim strQuery As String = "SELECT bannerND FROM Ds_FactDigital_Conf "
-		dtDescrip = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
-		If dtDescrip.Rows.Count > 0 Then
-			Return Mid(dtDescrip.Rows(0).Item("bannerND"), 1, 35)
+		dtBanner = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
+		If dtBanner.Rows.Count > 0 Then
+			Return Mid(dtBanner.Rows(0).Item("bannerND"), 1, 35)
 		Else
 			Return ""
 		End If
@@ -542,11 +542,11 @@ Module ModulePrincipal
 	''' Truncated to 255 characters.
 	''' </summary>
 	Public Function buscarMensajeNC() As String
-		Dim dtDescrip As New DataTable
+		Dim dtMensaje As New DataTable
 		Dim strQuery As String = "SELECT mensajeNC FROM Ds_FactDigital_Conf "
-		dtDescrip = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
-		If dtDescrip.Rows.Count > 0 Then
-			Return Mid(dtDescrip.Rows(0).Item("mensajeNC"), 1, 255)
+		dtMensaje = BaseDatos.HacerQuery(strQuery, CadenaConex).Copy
+		If dtMensaje.Rows.Count > 0 Then
+			Return Mid(dtMensaje.Rows(0).Item("mensajeNC"), 1, 255)
 		Else
 			Return ""
 		End If
