@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Threading.Tasks
 
 ''' <summary>
-''' The HTTP jobs against an HttpListener on 127.0.0.1.
+''' The HTTP helpers against an HttpListener on 127.0.0.1.
 ''' </summary>
 Public Class InternetTests
 
